@@ -41,7 +41,7 @@ namespace Talrarex
 			else
 				NewDays=iDay+(iMonth-7)*MaxDay+186+iDays;
 			if (NewDays<186)
-				strReturn=string.Format("{0:d4}/{1:d2}/{2:d2}",iYear+(NewDays+30)/30/12,(NewDays + 30)/30,((NewDays % 30) == 0 ? MaxDay : NewDays % 30));	
+				strReturn=string.Format("{0:d4}/{1:d2}/{2:d2}",iYear+(NewDays+30)/30/12,(NewDays + 29)/30,((NewDays % 30) == 0 ? MaxDay : NewDays % 30));	
 			else if (NewDays==186)
 				strReturn=string.Format("{0:d4}/{1:d2}/{2:d2}",iYear+NewDays/30/12,NewDays/30,(NewDays % 30) == 0 ? 31 : NewDays % 30);	
 			else if (NewDays>186)
@@ -91,7 +91,7 @@ namespace Talrarex
 				NewDays=iDay+(iMonth-7)*30+186-iDays;
 							
 			if (NewDays<186)
-				strReturn=string.Format("{0:d4}/{1:d2}/{2:d2}",iYear+(NewDays+31)/31/12,(NewDays + 31)/31,(NewDays % 31 == 0) ? MaxDay : NewDays % 31);	
+				strReturn=string.Format("{0:d4}/{1:d2}/{2:d2}",iYear+(NewDays+31)/31/12,(NewDays + 30)/31,(NewDays % 31 == 0) ? MaxDay : NewDays % 31);	
 			else if (NewDays==186)
 				strReturn=string.Format("{0:d4}/{1:d2}/{2:d2}",iYear+NewDays/MaxDay/12,NewDays/MaxDay,(NewDays % MaxDay == 0) ? MaxDay : NewDays % MaxDay);	
 			else if (NewDays>186)

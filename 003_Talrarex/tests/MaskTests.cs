@@ -1,0 +1,41 @@
+using System;
+using System.IO;
+using System.Web;
+using System.Web.UI.WebControls;
+using Talrarex;
+using Xunit;
+
+public class MaskTests
+{
+    // What the scripts write into the current response, as a page's request would hold it.
+    private static string Page(Action scripts)
+    {
+        var output = new StringWriter();
+        HttpContext.Current = new HttpContext(new HttpRequest("", "http://localhost/", ""), new HttpResponse(output));
+        scripts();
+        return output.ToString();
+    }
+
+    [Fact]
+    public void TextBoxScriptsGoIntoItsAttributes()
+    {
+        var box = new TextBox();
+        Mask.digit_textbox(box, "#,###");
+        Assert.StartsWith("if((event.keyCode < 48 || event.keyCode > 57)", box.Attributes["onkeydown"]);
+        Mask.keydown(box, "Button1");
+        Assert.Equal("event.returnValue=false; window.document.getElementById('Button1').click(); window.document.all('TextBox1').focus();", box.Attributes["onkeydown"]);
+        Mask.keypress(box, "13", "Button1");
+        Assert.StartsWith("javascript:if (event.keyCode=='13'){event.returnValue=false; window.document.getElementById('Button1').click();", box.Attributes["onkeypress"]);
+    }
+
+    [Fact]
+    public void PageScriptsAreWrittenIntoTheResponse()
+    {
+        string nl = Environment.NewLine;
+        Assert.Equal("<SCRIPT LANGUAGE=\"JavaScript\">" + nl + "alert(\"say \\\"hi\\\"\\nnow\")" + nl + "</SCRIPT>", Page(() => Mask.message("say \"hi\"\nnow")));
+        Assert.Equal("<SCRIPT LANGUAGE=\"JavaScript\">" + nl + "win.Close();" + nl + "</SCRIPT>", Page(() => Mask.window_close("win")));
+        Assert.Contains("Hidden1.value='';", Page(() => Mask.taeed("Sure?", "Hidden1")));
+        Assert.Contains(" window.open('r.aspx','win','top=1,left=3,height=2,width=4,scrollbars=6,directories=7,menubar=8,toolbar=9,status=10,resizeable=11,location=5')",
+            Page(() => Mask.window_open("win", "r.aspx", 1, 2, 3, 4, 5, 6, 7, 8, 9, 10, 11)));
+    }
+}
