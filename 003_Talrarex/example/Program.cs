@@ -3,7 +3,8 @@ using System.Web;
 using System.Web.UI.WebControls;
 using Talrarex;
 
-// Usage: TalrarexExample.exe YYYY/MM/DD DAYS NUMBER
+// Usage: TalrarexExample.exe YYYY/MM/DD DAYS NUMBER [FORM USER SYSTEM]
+// The access check reads the database that App.config's connection string Ertebat names.
 static class Program
 {
     static void Show(string name, object value)
@@ -20,7 +21,10 @@ static class Program
 
     static void Main(string[] args)
     {
-        // The web server's part: the current request's response writes to the console.
+        // The web server's part: the application's virtual and physical paths (its configuration
+        // file is this program's), and a current request whose response writes to the console.
+        AppDomain.CurrentDomain.SetData(".appVPath", "/");
+        AppDomain.CurrentDomain.SetData(".appPath", AppDomain.CurrentDomain.BaseDirectory);
         HttpContext.Current = new HttpContext(new HttpRequest("", "http://localhost/", ""), new HttpResponse(Console.Out));
 
         string date = args[0];
@@ -54,5 +58,12 @@ static class Program
         Mask.window_open("win", "report.aspx", 10, 300, 20, 400, 0, 1, 0, 0, 0, 1, 1);
         Mask.window_close("win");
         Console.WriteLine();
+
+        if (args.Length >= 6)
+        {
+            bool btnNew, btnEdit, btnDel, btnPrint;
+            bool open = Safhe.Dastresy(args[3], args[4], args[5], out btnNew, out btnEdit, out btnDel, out btnPrint);
+            Show("Dastresy", open + " (new " + btnNew + ", edit " + btnEdit + ", delete " + btnDel + ", print " + btnPrint + ")");
+        }
     }
 }

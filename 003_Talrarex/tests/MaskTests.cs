@@ -7,9 +7,13 @@ using Xunit;
 
 public class MaskTests
 {
-    // What the scripts write into the current response, as a page's request would hold it.
+    // What the scripts write into the current response, as a page's request would hold it. The
+    // web server's part: a hosted application in the test folder, which reads its Web.config.
     private static string Page(Action scripts)
     {
+        AppDomain.CurrentDomain.SetData(".appVPath", "/");
+        AppDomain.CurrentDomain.SetData(".appPath", AppDomain.CurrentDomain.BaseDirectory);
+        AppDomain.CurrentDomain.SetData(".:!MonoAspNetHostedApp!:.", "yes");
         var output = new StringWriter();
         HttpContext.Current = new HttpContext(new HttpRequest("", "http://localhost/", ""), new HttpResponse(output));
         scripts();
