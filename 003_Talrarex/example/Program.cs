@@ -45,9 +45,10 @@ static class Program
         Show("Mamouly", adad.Mamouly(args[2]));
         Show("Hazf_Ezafe", adad.Hazf_Ezafe(args[2]));
 
-        TextBox box = new TextBox();
+        TextBox box = new TextBox { Text = args[2].Split('.')[0] };
         Mask.digit_textbox(box, "#,###");
         Show("digit_textbox", box.Attributes["onkeydown"]);
+        Show("digit_textbox Text", box.Text);
         Mask.keydown(box, "Button1");
         Show("keydown", box.Attributes["onkeydown"]);
         Mask.keypress(box, "13", "Button1");

@@ -7,8 +7,8 @@ namespace Talrarex
 {
     public class Safhe
     {
-        private static SqlCommand cmd;
-        private static SqlDataReader dr;
+        [ThreadStatic] private static SqlCommand cmd;
+        [ThreadStatic] private static SqlDataReader dr;
         
         /// <summary>
         /// Decides whether the user may open the form and which actions are allowed. A row for this
@@ -186,16 +186,17 @@ namespace Talrarex
 
         public static void digit_textbox(System.Web.UI.WebControls.TextBox t, string format)
         {
-            // Filters keys on the client side. Only digit key codes 48 to 57 are meant to pass.
-            t.Attributes.Add("onkeydown", "if((event.keyCode < 48 || event.keyCode > 57)&&event.keycode != 8&&event.keycode != 13) event.returnValue = false;");
+            // Filters keys on the client side. Only digit key codes 48 to 57, Backspace (8) and
+            // Enter (13) pass.
+            t.Attributes.Add("onkeydown", "if((event.keyCode < 48 || event.keyCode > 57)&&event.keyCode != 8&&event.keyCode != 13) event.returnValue = false;");
 
             switch (format)
             {
                 case ("#,###"):
-                    mask(t.Text, "#,###"); break;
+                    t.Text = mask(t.Text, "#,###"); break;
 
                 case ("AAA"):
-                    mask(t.Text, "AAA"); break;
+                    t.Text = mask(t.Text, "AAA"); break;
             }
         }
 
@@ -230,49 +231,49 @@ namespace Talrarex
                         {
                             if (i == 3)
                             {
-                                s = s + ",";
+                                s = s + "," + d.Substring(c, 1);
                                 c++;
                                 continue;
                             }
                             if (i == 6)
                             {
-                                s = s + ",";
+                                s = s + "," + d.Substring(c, 1);
                                 c++;
                                 continue;
                             }
                             if (i == 9)
                             {
-                                s = s + ",";
+                                s = s + "," + d.Substring(c, 1);
                                 c++;
                                 continue;
                             }
                             if (i == 12)
                             {
-                                s = s + ",";
+                                s = s + "," + d.Substring(c, 1);
                                 c++;
                                 continue;
                             }
                             if (i == 15)
                             {
-                                s = s + ",";
+                                s = s + "," + d.Substring(c, 1);
                                 c++;
                                 continue;
                             }
                             if (i == 21)
                             {
-                                s = s + ",";
+                                s = s + "," + d.Substring(c, 1);
                                 c++;
                                 continue;
                             }
                             if (i == 23)
                             {
-                                s = s + ",";
+                                s = s + "," + d.Substring(c, 1);
                                 c++;
                                 continue;
                             }
                             if (i == 18)
                             {
-                                s = s + ",";
+                                s = s + "," + d.Substring(c, 1);
                                 c++;
                                 continue;
                             }
@@ -282,10 +283,10 @@ namespace Talrarex
                         return Satina.Strreverse(s);
 
                     case ("AAA"):
-                        return d.ToUpper();
+                        return Satina.Strreverse(d).ToUpper();
 
                     case ("aaa"):
-                        return d.ToLower();
+                        return Satina.Strreverse(d).ToLower();
 
                     case ("ymd"):
 
@@ -293,17 +294,17 @@ namespace Talrarex
 
                         // Slashes are placed at fixed positions of the digit string.
                         if (d.Length == 5)
-                            d = d.Substring(0, 3) + "/" + d.Substring(4, 1);
-                        else if (d.Length == 6) return d.Substring(0, 3) + "/" + d.Substring(4, 2);
-                        else if (d.Length == 7) d = d.Substring(0, 3) + "/" + d.Substring(4, 2) + "/" + d.Substring(6, 1);
-                        else if (d.Length == 8) d = d.Substring(0, 3) + "/" + d.Substring(4, 2) + "/" + d.Substring(6, 2);
-                        break;
+                            d = d.Substring(0, 4) + "/" + d.Substring(4, 1);
+                        else if (d.Length == 6) return d.Substring(0, 4) + "/" + d.Substring(4, 2);
+                        else if (d.Length == 7) d = d.Substring(0, 4) + "/" + d.Substring(4, 2) + "/" + d.Substring(6, 1);
+                        else if (d.Length == 8) d = d.Substring(0, 4) + "/" + d.Substring(4, 2) + "/" + d.Substring(6, 2);
+                        return d;
 
                     default:
-                        return d;
+                        return Satina.Strreverse(d);
                 }
             }
-            return d;
+            return Satina.Strreverse(d);
         }
 
         public static void message(String payam)
@@ -334,7 +335,7 @@ namespace Talrarex
         public static void window_close(string name)
         {
             HttpContext.Current.Response.Write("<SCRIPT LANGUAGE=\"JavaScript\">" + Environment.NewLine);
-            HttpContext.Current.Response.Write(name + ".Close();" + Environment.NewLine);
+            HttpContext.Current.Response.Write(name + ".close();" + Environment.NewLine);
             HttpContext.Current.Response.Write("</SCRIPT>");
         }
 
@@ -345,7 +346,7 @@ namespace Talrarex
         public static void window_open(string name, string url, int top, int height, int left, int width, int location, int scrollbars, int directories, int menubar, int toolbar, int status, int resizeable)
         {
             HttpContext.Current.Response.Write("<SCRIPT LANGUAGE=\"JavaScript\">" + Environment.NewLine);
-            HttpContext.Current.Response.Write(" window.open('" + url + "','" + name + "','top=" + top + ",left=" + left + ",height=" + height + ",width=" + width + ",scrollbars=" + scrollbars + ",directories=" + directories + ",menubar=" + menubar + ",toolbar=" + toolbar + ",status=" + status + ",resizeable=" + resizeable + ",location=" + location + "')" + Environment.NewLine);
+            HttpContext.Current.Response.Write(" window.open('" + url + "','" + name + "','top=" + top + ",left=" + left + ",height=" + height + ",width=" + width + ",scrollbars=" + scrollbars + ",directories=" + directories + ",menubar=" + menubar + ",toolbar=" + toolbar + ",status=" + status + ",resizable=" + resizeable + ",location=" + location + "')" + Environment.NewLine);
             HttpContext.Current.Response.Write("</SCRIPT>");
         }
     }

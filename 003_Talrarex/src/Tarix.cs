@@ -5,17 +5,17 @@ namespace Talrarex
 	using System.Globalization;
 			
 	/// <summary>
-	/// Helpers for Solar Hijri dates. Results pass through shared static fields, so concurrent
-	/// calls can overwrite each other's day, month and year.
+	/// Helpers for Solar Hijri dates. Results pass through static fields that each thread holds
+	/// for itself, so concurrent calls don't overwrite each other's day, month and year.
 	/// </summary>
 	public class Tarix
 	{
-		private static int iDay=0;
-		private static int iMonth=0;
-		private static int iYear=0;
+		[ThreadStatic] private static int iDay=0;
+		[ThreadStatic] private static int iMonth=0;
+		[ThreadStatic] private static int iYear=0;
 		private static string sDirection="ltr";
 
-		static string sHijriDate="";
+		[ThreadStatic] static string sHijriDate="";
 		public Tarix()
 		{
 			sHijriDate=Tabdil_shamsi(DateTime.Now);
@@ -43,7 +43,7 @@ namespace Talrarex
 			if (NewDays<186)
 				strReturn=string.Format("{0:d4}/{1:d2}/{2:d2}",iYear+(NewDays+30)/30/12,(NewDays + 29)/30,((NewDays % 30) == 0 ? MaxDay : NewDays % 30));	
 			else if (NewDays==186)
-				strReturn=string.Format("{0:d4}/{1:d2}/{2:d2}",iYear+NewDays/30/12,NewDays/30,(NewDays % 30) == 0 ? 31 : NewDays % 30);	
+				strReturn=string.Format("{0:d4}/{1:d2}/{2:d2}",iYear+NewDays/30/12,(NewDays + 29)/30,(NewDays % 30) == 0 ? 31 : NewDays % 30);	
 			else if (NewDays>186)
 				strReturn=string.Format("{0:d4}/{1:d2}/{2:d2}",((NewDays % (MaxDay * 12 + 6))==0 ? iYear+((NewDays-(MaxDay * 12 + 6)) / (MaxDay * 12 + 6)) : iYear+NewDays / (MaxDay * 12 + 6) ),((((NewDays-186)%30) == 0 ? (NewDays-186)/30 + 6 :(NewDays-186)/30 + 7) % 12 == 0 ?  12 :((NewDays-186)%30) == 0 ? (((NewDays-186)/30 + 6) % 12):(((NewDays-186)/30 + 7) % 12)),(((NewDays-186) % MaxDay) == 0) ? 30 : (NewDays-186) % MaxDay);	
 
@@ -89,6 +89,12 @@ namespace Talrarex
 				NewDays=(iDay+(iMonth-1)*MaxDay)-iDays;
 			else
 				NewDays=iDay+(iMonth-7)*30+186-iDays;
+			// A day before the first of the year falls in the previous year, counted as 366 days.
+			while (NewDays<=0)
+			{
+				NewDays+=366;
+				iYear--;
+			}
 							
 			if (NewDays<186)
 				strReturn=string.Format("{0:d4}/{1:d2}/{2:d2}",iYear+(NewDays+31)/31/12,(NewDays + 30)/31,(NewDays % 31 == 0) ? MaxDay : NewDays % 31);	
@@ -112,7 +118,7 @@ namespace Talrarex
 			iYear=(iDayOfYear <=79) ? iYearOld - 622 : iYearOld - 621;
 			if (iYearOld % 4 == 1)
 				iDayOfYear = iDayOfYear + 1;
-			if (iDayOfYear <=80)
+			if (dt.DayOfYear <=79)
 				iDayOfYear = iDayOfYear + 365;
 			// Rebases so day 1 falls on the first day of the Solar Hijri year.
 			iDayOfYear=iDayOfYear - 79;

@@ -5,7 +5,7 @@ namespace Talrarex
 
 	public class adad
 	{
-		private static char[] chNumber=new char[50];
+		[ThreadStatic] private static char[] chNumber=new char[50];
 		/// <summary>
 		/// Collapses each run of spaces to a single space and trims both ends.
 		/// </summary>

@@ -1,3 +1,4 @@
+using System.Threading.Tasks;
 using Talrarex;
 using Xunit;
 
@@ -16,5 +17,13 @@ public class AdadTests
     {
         Assert.Equal("1234567", adad.Mamouly("1,,234,567"));
         Assert.Equal("12 34 5", adad.Hazf_Ezafe("  12   34 5  "));
+    }
+
+    [Fact]
+    public async Task ConcurrentCallsKeepTheirOwnNumbers()
+    {
+        await Task.WhenAll(
+            Task.Factory.StartNew(() => { for (int i = 0; i < 100000; i++) Assert.Equal("1234567", adad.Mamouly("1,234,567")); }, TaskCreationOptions.LongRunning),
+            Task.Factory.StartNew(() => { for (int i = 0; i < 100000; i++) Assert.Equal("12", adad.Rialy("12.5")); }, TaskCreationOptions.LongRunning));
     }
 }

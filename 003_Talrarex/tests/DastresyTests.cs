@@ -4,6 +4,7 @@ using System.Diagnostics;
 using System.IO;
 using System.Net.Sockets;
 using System.Threading;
+using System.Threading.Tasks;
 using Talrarex;
 using Xunit;
 
@@ -73,11 +74,12 @@ public class DastresyTests : IClassFixture<StandIn>
             new object[] { form, user, system, read, add, edit, delete, print });
     }
 
-    // Dastresy's answer for frmSale, user ali and system acc, then new, edit, delete and print.
-    private static string Access()
+    // Dastresy's answer for frmSale, the user (ali when none) and system acc, then new, edit,
+    // delete and print.
+    private static string Access(string user = "ali")
     {
         bool btnNew, btnEdit, btnDel, btnPrint;
-        bool open = Safhe.Dastresy("frmSale", "ali", "acc", out btnNew, out btnEdit, out btnDel, out btnPrint);
+        bool open = Safhe.Dastresy("frmSale", user, "acc", out btnNew, out btnEdit, out btnDel, out btnPrint);
         return open + ": " + btnNew + " " + btnEdit + " " + btnDel + " " + btnPrint;
     }
 
@@ -115,5 +117,19 @@ public class DastresyTests : IClassFixture<StandIn>
         Row("All", "reza", "acc", true, true, true, true, true);
         Row("All", "ali", "pay", true, true, true, true, true);
         Assert.Equal("False: False False False False", Access());
+    }
+
+    [Fact]
+    public void ConcurrentChecksKeepTheirOwnRows()
+    {
+        Row("frmSale", "ali", "acc", true, true, false, true, true);
+        Row("All", "reza", "acc", true, false, true, true, false);
+        Parallel.For(0, 400, i =>
+        {
+            if (i % 2 == 0)
+                Assert.Equal("True: True False True True", Access());
+            else
+                Assert.Equal("True: False True True False", Access("reza"));
+        });
     }
 }

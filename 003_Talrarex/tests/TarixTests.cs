@@ -1,5 +1,6 @@
 using System;
 using System.Globalization;
+using System.Threading.Tasks;
 using Talrarex;
 using Xunit;
 
@@ -22,8 +23,18 @@ public class TarixTests
     {
         Assert.Equal("1399/01/31", Tarix.Menha_rooz("1399/02/05", 5));
         Assert.Equal("1399/02/21", Tarix.Menha_rooz("1399/02/26", 5));
+        Assert.Equal("1398/12/25", Tarix.Menha_rooz("1399/01/05", 10));
         Assert.Equal("1400/01/30", Tarix.Ezafe_rooz30("1400/01/01", 29));
         Assert.Equal("1399/03/01", Tarix.Ezafe_rooz30("1399/02/26", 5));
+        Assert.Equal("1399/07/06", Tarix.Ezafe_rooz30("1399/06/30", 6));
+    }
+
+    [Fact]
+    public async Task ConcurrentCallsKeepTheirOwnDates()
+    {
+        await Task.WhenAll(
+            Task.Factory.StartNew(() => { for (int i = 0; i < 100000; i++) Assert.Equal("1399/02/31", Tarix.Ezafe_rooz("1399/02/26", 5)); }, TaskCreationOptions.LongRunning),
+            Task.Factory.StartNew(() => { for (int i = 0; i < 100000; i++) Assert.Equal("1400/01/05", Tarix.Ezafe_rooz("1399/12/25", 10)); }, TaskCreationOptions.LongRunning));
     }
 
     [Fact]
