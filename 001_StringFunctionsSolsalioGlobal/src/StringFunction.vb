@@ -359,9 +359,9 @@ Public Class StringFunction
                 Return False
             End If
         ElseIf tt = 12 Then
-            ' Month 12 allows 30 days only when the full year is a multiple of 4 away from
-            ' 1379. For 83, 1383 - 1379 = 4, so day 30 passes.
-            If (Abs(Val(Sal.Text) + 1300 - 1379) Mod 4) = 0 Then
+            ' Month 12 allows 30 days only in a leap year of the Solar Hijri calendar. For 83,
+            ' 1383 is one, so day 30 passes.
+            If New System.Globalization.PersianCalendar().IsLeapYear(Val(Sal.Text) + 1300) Then
                 If Val(Rooz.Text) < 1 Or Val(Rooz.Text) > 30 Then
                     Rooz.Focus()
                     Return False

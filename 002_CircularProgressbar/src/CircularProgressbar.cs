@@ -51,13 +51,17 @@ namespace CircularProgressbar
             Pen pen = new Pen(Color.FromArgb(red, green, blue));
             Rectangle rect = new Rectangle(-Width / 2 + 3, -Height / 2 + 3, Width - 6, Height - 6);
             e.Graphics.DrawPie(pen, rect, 0, (int)(progress * 3.6));
-            e.Graphics.FillPie(new SolidBrush(Color.FromArgb(red, green, blue)), rect, 0, (int)(progress * 3.6));
+            using (var brush = new SolidBrush(Color.FromArgb(red, green, blue)))
+                e.Graphics.FillPie(brush, rect, 0, (int)(progress * 3.6));
+            pen.Dispose();
             pen = new Pen(Color.White);
             // A 10-pixel inset versus 3 leaves a 7-pixel coloured ring visible around the white
             // disc.
             rect = new Rectangle(-Width / 2 + 10, -Height / 2 + 10, Width - 20, Height - 20);
             e.Graphics.DrawPie(pen, rect, 0, 360);
-            e.Graphics.FillPie(new SolidBrush(Color.White), rect, 0, 360);
+            using (var brush = new SolidBrush(Color.White))
+                e.Graphics.FillPie(brush, rect, 0, 360);
+            pen.Dispose();
             // Undoing the rotation keeps the text upright; the translation stays, so the centred
             // rectangle still fits.
             e.Graphics.RotateTransform(90);
@@ -65,7 +69,10 @@ namespace CircularProgressbar
             var stringFormat = new StringFormat();
             stringFormat.LineAlignment = StringAlignment.Center;
             stringFormat.Alignment = StringAlignment.Center;
-            e.Graphics.DrawString(progress.ToString() + "%", new Font("B Titr", 24, FontStyle.Bold), new SolidBrush(Color.FromArgb(red , green, blue)), rect, stringFormat);
+            using (var font = new Font("B Titr", 24, FontStyle.Bold))
+            using (var brush = new SolidBrush(Color.FromArgb(red , green, blue)))
+                e.Graphics.DrawString(progress.ToString() + "%", font, brush, rect, stringFormat);
+            stringFormat.Dispose();
         }
 
         /// <summary>
