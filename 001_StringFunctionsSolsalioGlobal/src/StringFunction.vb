@@ -135,14 +135,14 @@ Public Class StringFunction
     Public Function GetStrNumber(ByVal Number As String) As String
         Dim s, s0, st As String
 
-        Dim HandeU As Integer = Len(Number) \ 3
+        Dim GroupCount As Integer = Len(Number) \ 3
 
         If Len(Number) Mod 3 <> 0 Then
-            HandeU += 1
+            GroupCount += 1
         End If
         Dim i As Integer
 
-        For i = 1 To HandeU
+        For i = 1 To GroupCount
             ' Takes group i counting from the right. The leftmost group may be shorter than
             ' three digits.
             st = Translate2(Microsoft.VisualBasic.Right(Microsoft.VisualBasic.Left(Number, Len(Number) - (i - 1) * 3), 3))
@@ -177,7 +177,6 @@ Public Class StringFunction
 
         Dim i, Ct, v As Integer
         Dim Ss, s0 As String
-        s0 = " و "
 
         v = Val(Number)
 
@@ -297,8 +296,7 @@ Public Class StringFunction
     Public Function UpperFirst(ByVal Str As String) As String
         If Str <> "" Then
             ' An empty string assigns nothing, so Nothing is returned.
-            UpperFirst = ""
-            UpperFirst = UpperFirst & UCase(Left(Str, 1)) & Right(Str, Len(Str) - 1)
+            UpperFirst = UCase(Left(Str, 1)) & Right(Str, Len(Str) - 1)
         End If
     End Function
 
@@ -346,19 +344,19 @@ Public Class StringFunction
             Sal.Focus()
             Return False
         End If
-        Dim tt As Double = Val(Mah.Text)
+        Dim MonthNumber As Double = Val(Mah.Text)
 
-        If tt >= 1 And tt <= 6 Then
+        If MonthNumber >= 1 And MonthNumber <= 6 Then
             If Val(Rooz.Text) < 1 Or Val(Rooz.Text) > 31 Then
                 Rooz.Focus()
                 Return False
             End If
-        ElseIf tt >= 7 And tt <= 11 Then
+        ElseIf MonthNumber >= 7 And MonthNumber <= 11 Then
             If Val(Rooz.Text) < 1 Or Val(Rooz.Text) > 30 Then
                 Rooz.Focus()
                 Return False
             End If
-        ElseIf tt = 12 Then
+        ElseIf MonthNumber = 12 Then
             ' Month 12 allows 30 days only in a leap year of the Solar Hijri calendar. For 83,
             ' 1383 is one, so day 30 passes.
             If New System.Globalization.PersianCalendar().IsLeapYear(Val(Sal.Text) + 1300) Then
