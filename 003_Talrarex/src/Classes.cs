@@ -15,26 +15,26 @@ namespace Talrarex
         /// exact form wins outright. Only when it is missing does the user's FORMID 'All' row for
         /// the system decide. With no row at all, the page is refused and every action is off.
         /// </summary>
-        public static bool Dastresy(System.String strFormID, System.String strUserID, string strSystemID, out bool btnNew, out bool btnEdit, out bool btnDel, out bool btnPrint)
+        public static bool Dastresy(string strFormID, string strUserID, string strSystemID, out bool btnNew, out bool btnEdit, out bool btnDel, out bool btnPrint)
         {
             // Flags hold the text of the database values. A bit column reads as "True" or "False".
             // A NULL reads as an empty string, which matches neither, so it leaves the default in
             // place.
-            System.String TaFrmRead = "True";
-            System.String TaFrmAdd = "True";
-            System.String TaFrmEdit = "True";
-            System.String TaFrmDel = "True";
-            System.String TaFrmPrint = "True";
+            string TaFrmRead = "True";
+            string TaFrmAdd = "True";
+            string TaFrmEdit = "True";
+            string TaFrmDel = "True";
+            string TaFrmPrint = "True";
 
-            System.String TaSysRead = "True";
-            System.String TaSysAdd = "True";
-            System.String TaSysEdit = "True";
-            System.String TaSysDel = "True";
-            System.String TaSysPrint = "True";
+            string TaSysRead = "True";
+            string TaSysAdd = "True";
+            string TaSysEdit = "True";
+            string TaSysDel = "True";
+            string TaSysPrint = "True";
 
             // Set to false only when no form-specific row exists. The system-level rules below use
             // it to turn actions back on.
-            System.Boolean ParentFormForm = true;
+            bool FormRowFound = true;
 
             // Every action starts as allowed. Each row can then only switch off the ones it marks
             // "False".
@@ -43,7 +43,7 @@ namespace Talrarex
             btnDel = true;
             btnPrint = true;
 
-            bool ek = false;
+            bool RowFound = false;
 
             SqlConnection cn = new SqlConnection(Satina.Ertebat);
 
@@ -59,7 +59,7 @@ namespace Talrarex
             dr = cmd.ExecuteReader();
             if (dr.Read())
             {
-                ek = true;
+                RowFound = true;
 
                 TaFrmRead = dr["READING"].ToString();
                 TaFrmAdd = dr["ADDING"].ToString();
@@ -93,7 +93,7 @@ namespace Talrarex
                 btnDel = false;
                 btnPrint = false;
 
-                ParentFormForm = false;
+                FormRowFound = false;
             }
 
 
@@ -102,7 +102,7 @@ namespace Talrarex
 
             // A form-specific row is final, so the system row is never consulted. A NULL READING
             // gives "" here and the page is refused.
-            if (ek == true)
+            if (RowFound)
                 return TaFrmRead == "True";
 
 
@@ -119,7 +119,7 @@ namespace Talrarex
 
             if (dr.Read())
             {
-                ek = true;
+                RowFound = true;
 
                 TaSysRead = dr["READING"].ToString();
                 TaSysAdd = dr["ADDING"].ToString();
@@ -141,22 +141,22 @@ namespace Talrarex
                     btnNew = false;
                 // Without a form row, each action follows the system row. For example, ADDING
                 // "True" and EDITING "False" give btnNew true and btnEdit false.
-                if (TaSysAdd == "True" && !ParentFormForm)
+                if (TaSysAdd == "True" && !FormRowFound)
                     btnNew = true;
 
                 if (TaSysEdit == "False" && TaFrmEdit == "False")
                     btnEdit = false;
-                if (TaSysEdit == "True" && !ParentFormForm)
+                if (TaSysEdit == "True" && !FormRowFound)
                     btnEdit = true;
 
                 if (TaSysDel == "False" && TaFrmDel == "False")
                     btnDel = false;
-                if (TaSysDel == "True" && !ParentFormForm)
+                if (TaSysDel == "True" && !FormRowFound)
                     btnDel = true;
 
                 if (TaSysPrint == "False" && TaFrmPrint == "False")
                     btnPrint = false;
-                if (TaSysPrint == "True" && !ParentFormForm)
+                if (TaSysPrint == "True" && !FormRowFound)
                     btnPrint = true;
             }
             else
@@ -176,8 +176,8 @@ namespace Talrarex
             if (cn.State == ConnectionState.Open)
                 cn.Close();
  
-            // ek is always true here, so the system READING value decides the result.
-            return (ek && (TaSysRead == "True"));
+            // RowFound is always true here, so the system READING value decides the result.
+            return (RowFound && (TaSysRead == "True"));
         }
     }
 
@@ -220,7 +220,6 @@ namespace Talrarex
             // count from the rightmost digit, and the result is reversed back at the end.
             string d = unmask(Satina.Strreverse(jomle));
             string s = "";
-            int c = 0;
             // Inputs shorter than 4 characters after stripping skip all formatting.
             if (d.Length >= 4)
             {
@@ -231,54 +230,45 @@ namespace Talrarex
                         {
                             if (i == 3)
                             {
-                                s = s + "," + d.Substring(c, 1);
-                                c++;
+                                s = s + "," + d.Substring(i, 1);
                                 continue;
                             }
                             if (i == 6)
                             {
-                                s = s + "," + d.Substring(c, 1);
-                                c++;
+                                s = s + "," + d.Substring(i, 1);
                                 continue;
                             }
                             if (i == 9)
                             {
-                                s = s + "," + d.Substring(c, 1);
-                                c++;
+                                s = s + "," + d.Substring(i, 1);
                                 continue;
                             }
                             if (i == 12)
                             {
-                                s = s + "," + d.Substring(c, 1);
-                                c++;
+                                s = s + "," + d.Substring(i, 1);
                                 continue;
                             }
                             if (i == 15)
                             {
-                                s = s + "," + d.Substring(c, 1);
-                                c++;
+                                s = s + "," + d.Substring(i, 1);
                                 continue;
                             }
                             if (i == 21)
                             {
-                                s = s + "," + d.Substring(c, 1);
-                                c++;
+                                s = s + "," + d.Substring(i, 1);
                                 continue;
                             }
                             if (i == 23)
                             {
-                                s = s + "," + d.Substring(c, 1);
-                                c++;
+                                s = s + "," + d.Substring(i, 1);
                                 continue;
                             }
                             if (i == 18)
                             {
-                                s = s + "," + d.Substring(c, 1);
-                                c++;
+                                s = s + "," + d.Substring(i, 1);
                                 continue;
                             }
-                            s = s + d.Substring(c, 1);
-                            c++;
+                            s = s + d.Substring(i, 1);
                         }
                         return Satina.Strreverse(s);
 
@@ -318,7 +308,7 @@ namespace Talrarex
 
         public static void taeed(String payam, String shey)
         {
-            string x = payam.Replace("\n", "\\n"); x = HttpUtility.JavaScriptStringEncode(payam.Replace("\"", "'")).Replace("*/", "*\\/");
+            string x = HttpUtility.JavaScriptStringEncode(payam.Replace("\"", "'")).Replace("*/", "*\\/");
             HttpContext.Current.Response.Write("<script language='javascript'>" + Environment.NewLine);
             HttpContext.Current.Response.Write(shey + ".value='';/* if(confirm( '" + x + "' )=true)" + Environment.NewLine);
             HttpContext.Current.Response.Write("'" + shey + "'.value='true';*/ ");
