@@ -111,12 +111,12 @@ namespace Talrarex
 		private static string Tabdil_shamsi(DateTime dt)
 		{	
 			
-			int iYearOld=dt.Year;
+			int iGregorianYear=dt.Year;
 			
 			int iDayOfYear=dt.DayOfYear;
 			// Day 79 of the Gregorian year is the cutoff for the year offset of 622 versus 621.
-			iYear=(iDayOfYear <=79) ? iYearOld - 622 : iYearOld - 621;
-			if (iYearOld % 4 == 1)
+			iYear=(iDayOfYear <=79) ? iGregorianYear - 622 : iGregorianYear - 621;
+			if (iGregorianYear % 4 == 1)
 				iDayOfYear = iDayOfYear + 1;
 			if (dt.DayOfYear <=79)
 				iDayOfYear = iDayOfYear + 365;
@@ -124,7 +124,7 @@ namespace Talrarex
 			iDayOfYear=iDayOfYear - 79;
 			if (iDayOfYear <= 186)
 			{
-				iMonth=Convert.ToInt32(iDayOfYear / 31);
+				iMonth=iDayOfYear / 31;
 				iDay=iDayOfYear - (iMonth * 31);
 				// A zero remainder means the last day of the previous month, not day 0 of the
 				// next. For example, day 62 gives month 2, day 31.
@@ -137,7 +137,7 @@ namespace Talrarex
 			else
 			{
 				iDayOfYear = iDayOfYear - 186;
-				iMonth=Convert.ToInt32(iDayOfYear / 30);
+				iMonth=iDayOfYear / 30;
 				iDay=iDayOfYear - (iMonth * 30);
 				iMonth = iMonth+7;
 				if (iDay==0)
@@ -206,9 +206,7 @@ namespace Talrarex
 		/// </summary>
 		public static object ReverseTarikh(string tarikh)
 		{
-			string tarikh2="";
-			tarikh2=""+tarikh.Substring(6,4)+"/"+tarikh.Substring(3,2)+"/"+tarikh.Substring(0,2);
-				return tarikh2;		
+			return tarikh.Substring(6,4)+"/"+tarikh.Substring(3,2)+"/"+tarikh.Substring(0,2);
 		}
 		/// <summary>
 		/// Whole days from now until a Solar Hijri due date in yyyy/MM/dd form; past dates give
@@ -216,9 +214,9 @@ namespace Talrarex
 		/// </summary>
 		public static Int32 GetDateDiffer(string tarikhSarresid)
 		{
-		System.Globalization.PersianCalendar PersianDate=new System.Globalization.PersianCalendar();
-			DateTime PersianDiffer=PersianDate.ToDateTime(Convert.ToInt32(tarikhSarresid.Split('/')[0]), Convert.ToInt32(tarikhSarresid.Split('/')[1]), Convert.ToInt32(tarikhSarresid.Split('/')[2]), 1, 1, 1, 1, 1);
-		TimeSpan ts=PersianDiffer-DateTime.Now;
+		PersianCalendar PersianCal=new PersianCalendar();
+			DateTime DueDate=PersianCal.ToDateTime(Convert.ToInt32(tarikhSarresid.Split('/')[0]), Convert.ToInt32(tarikhSarresid.Split('/')[1]), Convert.ToInt32(tarikhSarresid.Split('/')[2]), 1, 1, 1, 1, 1);
+		TimeSpan ts=DueDate-DateTime.Now;
 		return ts.Days;
 		}
 			}	

@@ -14,18 +14,17 @@ namespace Talrarex
 			string RetVal="";
 
 			
-			char[] GregorianChars=new char[str.Length];			
+			char[] strChars=str.ToCharArray();
 			int Fasele=0;
-			GregorianChars=str.ToCharArray();
-			for (int i=0;i<GregorianChars.Length ;i++)  
+			for (int i=0;i<strChars.Length ;i++)  
 			{
-				if (Fasele>0 && GregorianChars[i]!=' ')
+				if (Fasele>0 && strChars[i]!=' ')
 				{
 					Fasele=0;
 					RetVal+=" ";
 				}
-				if (GregorianChars[i]!=' ')
-					RetVal+=GregorianChars[i];
+				if (strChars[i]!=' ')
+					RetVal+=strChars[i];
 				else
 					Fasele+=1;
 
